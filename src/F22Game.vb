@@ -591,6 +591,12 @@ Module F22Game
             Invalidate()
         End Sub
 
+        Private Sub FirePlayerBullet()
+            ' one bullet from the fighter's nose, rising straight up
+            bullets.Add(New Bullet(playerX + playerSize \ 2 - 4, playerY - 12, -10))
+            If soundShoot IsNot Nothing Then soundShoot.Play()
+        End Sub
+
         Private Sub SpawnEnemyForLevel()
             ' pick enemy type based on level and randomness
             Dim choice = rnd.Next(0, 100)
