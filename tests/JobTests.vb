@@ -165,4 +165,23 @@ Public Class JobTests
         Press(Keys.Escape)
         Assert.True(Form.IsDisposed)
     End Sub
+
+    <Fact>
+    Public Sub Sounds_AreLoadedFromTheSoundsFolderBesideTheExe()
+        ' Sounds are looked up beside the started exe, so the game runs as a player starts it;
+        ' mono's trace shows each SoundPlayer it creates.
+        Dim exe = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "F22.exe")
+        Dim start As New ProcessStartInfo("mono", "--trace=T:System.Media.SoundPlayer """ & exe & """") With {
+            .UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim trace As String
+        Using game = Process.Start(start)
+            Dim output = game.StandardOutput.ReadToEndAsync()
+            Threading.Thread.Sleep(5000)
+            game.Kill()
+            trace = output.Result
+        End Using
+        For Each name In {"shoot", "explosion", "powerup", "boss_enter", "levelup"}
+            Assert.Contains(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Sounds", name & ".wav"), trace)
+        Next
+    End Sub
 End Class
