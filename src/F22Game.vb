@@ -842,7 +842,7 @@ Module F22Game
     '============================
     Public Class Star
         Public Property X As Integer
-        Public Property Y As Integer
+        Public Property Y As Single
         Public Property Size As Integer
         Public Property Speed As Single
 
