@@ -178,15 +178,23 @@ Public Class JobTests
         Dim exe = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "F22.exe")
         Dim start As New ProcessStartInfo("mono", "--trace=T:System.Media.SoundPlayer """ & exe & """") With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
-        Dim trace As String
+        Dim trace As New Text.StringBuilder()
         Using game = Process.Start(start)
-            Dim output = game.StandardOutput.ReadToEndAsync()
-            Threading.Thread.Sleep(5000)
+            Task.Run(Sub()
+                         Dim line As String
+                         Do
+                             line = game.StandardOutput.ReadLine()
+                             SyncLock trace
+                                 trace.AppendLine(line)
+                             End SyncLock
+                         Loop Until line Is Nothing OrElse line.Contains("levelup.wav")
+                     End Sub).Wait(60000)
             game.Kill()
-            trace = output.Result
         End Using
-        For Each name In {"shoot", "explosion", "powerup", "boss_enter", "levelup"}
-            Assert.Contains(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Sounds", name & ".wav"), trace)
-        Next
+        SyncLock trace
+            For Each name In {"shoot", "explosion", "powerup", "boss_enter", "levelup"}
+                Assert.Contains(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Sounds", name & ".wav"), trace.ToString())
+            Next
+        End SyncLock
     End Sub
 End Class
