@@ -280,9 +280,9 @@ Module F22Game
                 eb.Y = eb.Y + enemyBullets(i).Vy
                 eb.X = eb.X + enemyBullets(i).Vx
 
-                ' Enemy bullets are discarded only past the bottom edge + 40 or 80 px beyond
+                ' Enemy bullets are discarded 40 px past the bottom or the top, or 80 px beyond
                 ' either side.
-                If eb.Y > ClientSize.Height + 40 OrElse eb.X < -80 OrElse eb.X > ClientSize.Width + 80 Then
+                If eb.Y > ClientSize.Height + 40 OrElse eb.Y < -40 OrElse eb.X < -80 OrElse eb.X > ClientSize.Width + 80 Then
                     enemyBullets.RemoveAt(i)
                 End If
             Next

@@ -82,6 +82,14 @@ Public Class JobTests
         Assert.Same(shooter, Enemies.Single())
         Dim shot = EnemyBullets.Single()
         Assert.True(shot.Vy > 3 AndAlso Math.Abs(shot.Vx) <= 1)
+        EnemyBullets.Clear()
+        shooter.Y = 700
+        Tick()
+        shooter.ShootProbability = 0
+        SetField("playerX", 0)
+        Assert.True(EnemyBullets.Single().Vy < 0)
+        Tick(200)
+        Assert.Empty(EnemyBullets)
     End Sub
 
     <Fact>
