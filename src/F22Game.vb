@@ -311,7 +311,7 @@ Module F22Game
                         ' compute vector to player
                         Dim dx = playerX + playerSize \ 2 - shot.X
                         Dim dy = playerY + playerSize \ 2 - shot.Y
-                        Dim dist = Math.Sqrt(CDbl(dx * dx + dy * dy))
+                        Dim dist = Math.Sqrt(dx * dx + dy * dy)
                         If dist <> 0 Then
                             shot.Vx = CInt(dx / dist * en.ShotSpeed)
                             shot.Vy = CInt(dy / dist * en.ShotSpeed)
@@ -375,7 +375,7 @@ Module F22Game
                                 Dim bb = New Bullet(bx, by, 6)
                                 Dim dx = playerX + playerSize \ 2 - bb.X
                                 Dim dy = playerY + playerSize \ 2 - bb.Y
-                                Dim dist = Math.Sqrt(CDbl(dx * dx + dy * dy))
+                                Dim dist = Math.Sqrt(dx * dx + dy * dy)
                                 ' If the distance is zero, the bullet keeps Vx 0 and Vy 6.
                                 If dist <> 0 Then
                                     bb.Vx = CInt(dx / dist * 4)
@@ -400,7 +400,7 @@ Module F22Game
                                     Dim by = CInt(Math.Sin(ang) * (4 + ring))
                                     ' The third Bullet argument is Vy, so the rounded sine becomes
                                     ' the vertical speed here.
-                                    Dim bb = New Bullet(activeBoss.X + activeBoss.Size \ 2, activeBoss.Y + activeBoss.Size \ 2, CInt(by))
+                                    Dim bb = New Bullet(activeBoss.X + activeBoss.Size \ 2, activeBoss.Y + activeBoss.Size \ 2, by)
                                     bb.Vx = bx
                                     enemyBullets.Add(bb)
                                 Next
@@ -410,7 +410,7 @@ Module F22Game
                                 ' Five heavy bolts spaced 18 px apart, falling at 10 with Vx from
                                 ' -2 to 2.
                                 Dim bb = New Bullet(activeBoss.X + activeBoss.Size \ 2 + k * 18, activeBoss.Y + activeBoss.Size, 10)
-                                bb.Vx = k * 1
+                                bb.Vx = k
                                 bb.W = 6 : bb.H = 18
                                 bb.Damage = 2
                                 enemyBullets.Add(bb)
@@ -963,9 +963,9 @@ Module F22Game
                     Y += Speed ' straight down
                 Case EnemyType.Kamikaze
                     ' dive toward player
-                    Dim dx = (CInt(playerX) + 20) - (CInt(X) + CInt(Size \ 2))
-                    Dim dy = (CInt(playerY) + 20) - (CInt(Y) + CInt(Size \ 2))
-                    Dim dist = Math.Sqrt(CDbl(dx * dx + dy * dy))
+                    Dim dx = (playerX + 20) - (X + Size \ 2)
+                    Dim dy = (playerY + 20) - (Y + Size \ 2)
+                    Dim dist = Math.Sqrt(dx * dx + dy * dy)
                     If dist <> 0 Then
                         ' Movement toward the player is normalised, so the enemy closes in at
                         ' Speed + 3 px per tick in any direction.
@@ -978,7 +978,7 @@ Module F22Game
                     ' sniper has a slower descent (shooting is handled in GameForm)
                     Y += Math.Max(1, Speed - 1)
                     ' minor sway
-                    X += CInt(Math.Sign(playerX - X) * CInt(Math.Min(2, Math.Abs(playerX - X) \ 20 + 1)))
+                    X += Math.Sign(playerX - X) * Math.Min(2, Math.Abs(playerX - X) \ 20 + 1)
                 Case EnemyType.Orbiter
                     ' orbit movement
                     angle += 0.06
@@ -1054,9 +1054,8 @@ Module F22Game
                     ' occasionally dive
                     Y += 12
                 Else
-                    ' CInt of a sine times 1 can only give -1, 0 or 1. This is a small vertical
-                    ' jitter.
-                    Y += CInt(Math.Sin(Environment.TickCount / 400.0) * 1)
+                    ' CInt of a sine can only give -1, 0 or 1. This is a small vertical jitter.
+                    Y += CInt(Math.Sin(Environment.TickCount / 400.0))
                 End If
             End If
 
