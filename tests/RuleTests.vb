@@ -29,7 +29,7 @@ Public Class RuleTests
                          Return EnemyBullets
                      End Function
         Dim fan = volley(1120)
-        Assert.Equal({-4, -2, 0, 2, 4}, fan.Select(Function(b) b.Vx - 0))
+        Assert.Equal({-4, -2, 0, 2, 4}, fan.Select(Function(b) b.Vx))
         Assert.Equal(9, volley(700).Count)
         Dim heavy = volley(300)
         Assert.Equal(41, heavy.Count)
