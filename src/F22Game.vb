@@ -264,8 +264,8 @@ Module F22Game
             ' ============================
             For i = bullets.Count - 1 To 0 Step -1
                 Dim b = bullets(i)
-                b.Y = b.Y + bullets(i).Vy
-                b.X = b.X + bullets(i).Vx
+                b.Y += b.Vy
+                b.X += b.Vx
                 ' Player bullets are discarded 40 px above the top or 60 px beyond either side.
                 If b.Y < -40 OrElse b.X < -60 OrElse b.X > ClientSize.Width + 60 Then
                     bullets.RemoveAt(i)
@@ -277,8 +277,8 @@ Module F22Game
             ' ============================
             For i = enemyBullets.Count - 1 To 0 Step -1
                 Dim eb = enemyBullets(i)
-                eb.Y = eb.Y + enemyBullets(i).Vy
-                eb.X = eb.X + enemyBullets(i).Vx
+                eb.Y += eb.Vy
+                eb.X += eb.Vx
 
                 ' Enemy bullets are discarded 40 px past the bottom or the top, or 80 px beyond
                 ' either side.
@@ -736,19 +736,19 @@ Module F22Game
         Private Sub DrawPlayer(g As Graphics, x As Integer, y As Integer, size As Integer, shield As Integer)
             Dim half = size \ 2
             Dim triangle = {
-                New Point(x + size \ 2, y),
+                New Point(x + half, y),
                 New Point(x + size, y + half),
                 New Point(x, y + half)
             }
             g.FillPolygon(Brushes.LightBlue, triangle)
             ' small base rectangle
-            g.FillRectangle(Brushes.SteelBlue, x + size \ 4, y + half, size - size \ 2, size \ 3)
+            g.FillRectangle(Brushes.SteelBlue, x + size \ 4, y + half, size - half, size \ 3)
 
             ' cockpit
             Dim cockpit = {
-                New Point(x + size \ 2, y + half),
-                New Point(x + size + size \ 2 - 6, y + size \ 2),
-                New Point(x + size \ 2, y + size \ 2)
+                New Point(x + half, y + half),
+                New Point(x + size + half - 6, y + half),
+                New Point(x + half, y + half)
             }
             g.FillPolygon(Brushes.SlateGray, cockpit)
 
@@ -947,8 +947,7 @@ Module F22Game
             Select Case Type
                 Case EnemyType.Flocker
                     ' loose horizontal drift & down movement with small sinusoid for alive look
-                    Dim cx = playerX
-                    Dim dx = cx - (X + Size \ 2)
+                    Dim dx = playerX - (X + Size \ 2)
                     ' The step is Min(3, |dx| \ 10 + 1): dx = 25 gives 3 and dx = 5 gives 1.
                     ' Math.Sign(0) is 0, so there is no jitter when aligned. The target is playerX
                     ' itself, not the player's centre.
