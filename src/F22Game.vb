@@ -45,7 +45,7 @@ Module F22Game
         Private enemySpawnTimer As Integer = 0
         Private enemySpawnInterval As Integer = 60 ' lower -> more difficulty
         Private canShootCooldown As Integer = 0
-        Private baseFireDelay As Integer = 12 ' used for shooter's normal rate
+        Private baseFireDelay As Integer = 12 ' the player's normal fire rate
         Private rapidFireTicksLeft As Integer = 0
 
         ' Input flags (WASD + Arrows)
@@ -396,12 +396,12 @@ Module F22Game
                                     ' CInt rounds each component to an integer, so bullets close
                                     ' to vertical or horizontal lose their small component
                                     ' entirely. Bullets with a negative Vy travel upward.
-                                    Dim bx = CInt(Math.Cos(ang) * (4 + ring))
-                                    Dim by = CInt(Math.Sin(ang) * (4 + ring))
+                                    Dim vx = CInt(Math.Cos(ang) * (4 + ring))
+                                    Dim vy = CInt(Math.Sin(ang) * (4 + ring))
                                     ' The third Bullet argument is Vy, so the rounded sine becomes
                                     ' the vertical speed here.
-                                    Dim bb = New Bullet(activeBoss.X + activeBoss.Size \ 2, activeBoss.Y + activeBoss.Size \ 2, by)
-                                    bb.Vx = bx
+                                    Dim bb = New Bullet(activeBoss.X + activeBoss.Size \ 2, activeBoss.Y + activeBoss.Size \ 2, vy)
+                                    bb.Vx = vx
                                     enemyBullets.Add(bb)
                                 Next
                             Next
@@ -1034,11 +1034,11 @@ Module F22Game
 
         Public Sub Update(bounds As Size, playerX As Integer, playerY As Integer, r As Random)
             ' sway and descend a bit for aliveness
-            Dim bX = bounds.Width \ 2 - Size \ 2
+            Dim centerX = bounds.Width \ 2 - Size \ 2
             ' The sway target follows Environment.TickCount, which counts milliseconds, so the
             ' sway runs on wall-clock time rather than on game ticks. The period is about 2π × 700
             ' ≈ 4.4 s, and the target moves ±140 px around the centred X.
-            Dim tx = bX + CInt(Math.Sin((Y + Environment.TickCount) / 700.0) * 140)
+            Dim tx = centerX + CInt(Math.Sin((Y + Environment.TickCount) / 700.0) * 140)
             Dim dx = tx - X
             X += Math.Sign(dx) * Math.Min(4, Math.Abs(dx) \ 6 + 1)
 
